@@ -206,6 +206,7 @@ Public Class mFrmMT2491
         gobjSNAME.mobjcommDB = gobjCommDB
         gobjSystm.mobjcommDB = gobjCommDB
         gFrmプリント範囲.gobjCommDB = gobjCommDB
+        gFrm集計明細.gobjCommDB = gobjCommDB
 
         gobjCommDB.pfcGetSysdate()                                              'システム日付の取得
         gintSTART_Date = gobjCommDB.mintSYSDATE
@@ -355,7 +356,7 @@ Public Class mFrmMT2491
 
         'バージョン情報取得
         mblnModeASP = False
-        Info = FileVersionInfo.GetVersionInfo(gstrAPL_PATH + "\clsCommDB.dll")
+        Info = FileVersionInfo.GetVersionInfo(System.IO.Path.Combine(gstrAPL_PATH, "clsCommDB.dll"))
         ' The dots are removed and the rest is read as one number, so four parts 2, 0, 5 and 0
         ' give 2050. ASP mode hides the F17 settings key.
         If Val(Info.ProductVersion.Replace(".", "")) >= 2050 Then

@@ -1,0 +1,98 @@
+Imports System.Reflection
+Imports MT2491
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts the program once for all tests, as mFrmMT2491 itself starts: Load, then Shown, which
+''' opens the input dialog; a timer notes the dialog as shown and presses F1 to close it.
+''' The database is seeded by the tests.
+''' </summary>
+Friend Module modTest
+
+    Friend Const C_SEED As String =
+        "DELETE FROM TENPO; DELETE FROM BUNRI; DELETE FROM BUMON; DELETE FROM SIIRE; DELETE FROM MAKER; DELETE FROM HINBAN;" &
+        "DELETE FROM SYOHN; DELETE FROM SNAME; DELETE FROM SYSTM; DELETE FROM ZAIKO;" &
+        "INSERT INTO TENPO VALUES (1,1,'渋谷店'),(1,2,'新宿店');" &
+        "INSERT INTO BUNRI VALUES (1,10,'衣料'),(1,20,'雑貨');" &
+        "INSERT INTO BUMON VALUES (1,100,'紳士',10,1),(1,200,'婦人',20,2);" &
+        "INSERT INTO SIIRE VALUES (1,500,'東京商事'),(1,600,'大阪商事');" &
+        "INSERT INTO MAKER VALUES (1,900,'メーカーＡ'),(1,901,'メーカーＢ');" &
+        "INSERT INTO HINBAN VALUES (1,900,'A001','ポロシャツ'),(1,900,'B002','ジャケット');" &
+        "INSERT INTO SNAME VALUES (1,8,1,'白',NULL,NULL),(1,8,2,'黒',NULL,NULL),(1,6,1,'S',NULL,NULL),(1,6,2,'M',NULL,NULL),(1,6,3,'L',NULL,NULL)," &
+        " (1,999,130,NULL,'Ｓ',NULL),(1,999,131,NULL,'1',NULL),(1,999,132,NULL,'Ｍ',NULL),(1,999,133,NULL,'2',NULL),(1,999,134,NULL,'Ｌ',NULL),(1,999,135,NULL,'3',NULL)," &
+        " (1,999,136,NULL,'ＬＬ',NULL),(1,999,137,NULL,'4',NULL),(1,999,138,NULL,'3L',NULL),(1,999,139,NULL,'5',NULL),(1,999,140,NULL,'F',NULL),(1,999,141,NULL,'6',NULL);" &
+        "INSERT INTO SYSTM VALUES (1,3,31);" &
+        "INSERT INTO SYOHN VALUES (1,1,'A001',1,'白',1,'S',3000,100,500,900),(1,1,'A001',1,'白',2,'M',3200,100,500,900),(1,1,'A001',2,'黒',2,'M',3500,100,500,900)," &
+        " (1,1,'B002',1,'白',3,'L',9000,200,600,900),(1,1,'C003',1,'白',4,'LL',1000,100,500,901),(1,2,'A001',1,'白',1,'S',3000,100,500,900);" &
+        "INSERT INTO ZAIKO VALUES (1,1,20261201,1,'A001',1,'白',1,'S',100,500,900,10,30000,20000)," &
+        " (1,1,20261202,7,'A001',1,'白',2,'M',100,500,900,4,12800,8000)," &
+        " (1,1,20261203,11,'A001',1,'白',1,'S',100,500,900,3,9000,6000)," &
+        " (1,1,20261203,1,'A001',2,'黒',2,'M',100,500,900,5,17500,10000)," &
+        " (1,1,20261220,1,'A001',2,'黒',2,'M',100,500,900,50,175000,100000)," &
+        " (1,1,20261205,1,'B002',1,'白',3,'L',200,600,900,2,18000,12000)," &
+        " (1,1,20261206,11,'B002',1,'白',3,'L',200,600,900,2,18000,12000)," &
+        " (1,2,20261201,1,'A001',1,'白',1,'S',100,500,900,6,18000,12000);"
+
+    Friend gfrmMain As mFrmMT2491
+    ''' <summary>
+    ''' What the dialog showed while it was open: "name=text" for each visible control.
+    ''' </summary>
+    Friend gstrShown As New List(Of String)
+
+    Friend Sub subStart()
+        If gfrmMain IsNot Nothing Then Exit Sub
+        subExec(C_SEED)
+        gfrmMain = New mFrmMT2491
+        fncCall("mFrmMT2491_Load", Nothing, EventArgs.Empty)
+        Dim tmr As New Timer With {.Interval = 300}
+        AddHandler tmr.Tick, Sub()
+                                 If Not gFrmプリント範囲.Visible Then Exit Sub
+                                 tmr.Stop()
+                                 subNote(gFrmプリント範囲)
+                                 subKey(Keys.F1)
+                             End Sub
+        tmr.Start()
+        fncCall("FrmMT2491_Shown", Nothing, EventArgs.Empty)
+    End Sub
+
+    Private Sub subNote(ByVal ctlParent As Control)
+        For Each ctl As Control In ctlParent.Controls
+            If Not ctl.Visible Then Continue For
+            Dim chk As CheckBox = TryCast(ctl, CheckBox)
+            Dim rbn As RadioButton = TryCast(ctl, RadioButton)
+            gstrShown.Add(ctl.Name & "=" & ctl.Text & If(chk IsNot Nothing AndAlso chk.Checked, "☑", "") & If(rbn IsNot Nothing AndAlso rbn.Checked, "◉", ""))
+            subNote(ctl)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Presses a key on the input dialog, as the keyboard does.
+    ''' </summary>
+    Friend Sub subKey(ByVal keyData As Keys)
+        GetType(Form).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(gFrmプリント範囲, New Object() {New KeyEventArgs(keyData)})
+    End Sub
+
+    ''' <summary>
+    ''' Calls one of mFrmMT2491's own methods.
+    ''' </summary>
+    Friend Function fncCall(ByVal strName As String, ByVal ParamArray objArgs() As Object) As Object
+        Return GetType(mFrmMT2491).GetMethod(strName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(gfrmMain, objArgs)
+    End Function
+
+    Private mobjCommDB As clsCommDB.mclsCommDB
+
+    ''' <summary>
+    ''' Runs SQL on a connection of its own, made from the program's settings file.
+    ''' </summary>
+    Friend Sub subExec(ByVal strSQL As String)
+        If mobjCommDB Is Nothing Then
+            mobjCommDB = New clsCommDB.mclsCommDB With {.mstrPATH = Application.StartupPath}
+            mobjCommDB.pfc共通開始(Nothing)
+            mobjCommDB.pfcDBOpen()
+        End If
+        Dim DB_COM As New OracleCommand(strSQL, mobjCommDB.mcnnMate)
+        DB_COM.ExecuteNonQuery()
+    End Sub
+
+End Module
