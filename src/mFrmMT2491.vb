@@ -510,6 +510,8 @@ Public Class mFrmMT2491
             ' Blocks until the dialog closes. Its key presses come back through gFrmプリント範囲_Out.
             .ShowDialog()
 
+            ' Mono ignores Close on a disabled form, and this one is disabled from the designer.
+            Me.Enabled = True
             Me.Close()
 
         End With

@@ -36,34 +36,50 @@ Friend Module modTest
 
     Friend gfrmMain As mFrmMT2491
     ''' <summary>
-    ''' What the dialog showed while it was open: "name=text" for each visible control.
+    ''' What the dialog showed while it was open at the start: "name=text" for each visible
+    ''' text box, check box and radio button.
     ''' </summary>
     Friend gstrShown As New List(Of String)
+    Friend gblnClosedByF1 As Boolean
 
     Friend Sub subStart()
         If gfrmMain IsNot Nothing Then Exit Sub
         subExec(C_SEED)
         gfrmMain = New mFrmMT2491
         fncCall("mFrmMT2491_Load", Nothing, EventArgs.Empty)
-        Dim tmr As New Timer With {.Interval = 300}
-        AddHandler tmr.Tick, Sub()
-                                 If Not gFrmプリント範囲.Visible Then Exit Sub
-                                 tmr.Stop()
-                                 subNote(gFrmプリント範囲)
-                                 subKey(Keys.F1)
-                             End Sub
-        tmr.Start()
+        subWhenShown(gFrmプリント範囲, Sub()
+                                          subNote()
+                                          subKey(Keys.F1)
+                                      End Sub)
         fncCall("FrmMT2491_Shown", Nothing, EventArgs.Empty)
+        gblnClosedByF1 = Not gFrmプリント範囲.Visible
     End Sub
 
-    Private Sub subNote(ByVal ctlParent As Control)
-        For Each ctl As Control In ctlParent.Controls
-            If Not ctl.Visible Then Continue For
-            Dim chk As CheckBox = TryCast(ctl, CheckBox)
-            Dim rbn As RadioButton = TryCast(ctl, RadioButton)
-            gstrShown.Add(ctl.Name & "=" & ctl.Text & If(chk IsNot Nothing AndAlso chk.Checked, "☑", "") & If(rbn IsNot Nothing AndAlso rbn.Checked, "◉", ""))
-            subNote(ctl)
+    Private Sub subNote()
+        For Each fld As FieldInfo In gFrmプリント範囲.GetType().GetFields().Where(Function(f) GetType(TextBox).IsAssignableFrom(f.FieldType))
+            Dim txt As TextBox = CType(fld.GetValue(gFrmプリント範囲), TextBox)
+            If txt.Visible Then gstrShown.Add(fld.Name & "=" & txt.Text)
         Next
+        For Each chk As CheckBox In gFrmプリント範囲.Controls.OfType(Of GroupBox).SelectMany(Function(g) g.Controls.OfType(Of CheckBox))
+            gstrShown.Add(chk.Name & "=" & chk.Text & If(chk.Checked, "☑", ""))
+        Next
+        For Each rbn As RadioButton In gFrmプリント範囲.Controls.OfType(Of GroupBox).SelectMany(Function(g) g.Controls.OfType(Of RadioButton))
+            gstrShown.Add(rbn.Name & "=" & rbn.Text & If(rbn.Checked, "◉", ""))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs subDo once frm is on the screen, from a timer of the same thread, so that a modal
+    ''' form can be worked while it is open.
+    ''' </summary>
+    Friend Sub subWhenShown(ByVal frm As Form, ByVal subDo As Action)
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 If Not frm.Visible Then Exit Sub
+                                 tmr.Stop()
+                                 subDo()
+                             End Sub
+        tmr.Start()
     End Sub
 
     ''' <summary>

@@ -35,7 +35,7 @@ Namespace Frmプリント範囲
             mstrTable = strTable
             Me.Text = strTitle
             Me.ClientSize = New Size(320, 400)
-            Me.StartPosition = FormStartPosition.CenterParent
+            Me.StartPosition = FormStartPosition.CenterScreen
             Dim btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
             mclbList.Dock = DockStyle.Fill
             Me.Controls.Add(mclbList)

@@ -315,7 +315,7 @@ Namespace Frmプリント範囲
         '---------------------------------------------------------------------------------------
         '//入力チェック：誤りのある間 mblnERR_On を立て、項目の Memo1 を表示
         '---------------------------------------------------------------------------------------
-        Public Function fnc入力チェック() As Boolean
+        Private Function fnc入力チェック() As Boolean
             For Each intI As Integer In mintItem
                 If gudt項目Data(intI).mintFlag = 1 AndAlso Not fnc項目チェック(intI) Then
                     mblnERR_On = True
@@ -333,7 +333,7 @@ Namespace Frmプリント範囲
         End Function
 
         Private Function fnc項目チェック(ByVal intI As Integer) As Boolean
-            Dim blnTo As Boolean = mtxtTo(intI).Visible AndAlso gudt項目Data(intI).mintToTxtFlag = 1
+            Dim blnTo As Boolean = (gudt項目Data(intI).mintToTxtFlag = 1)
             Dim strText() As String = If(blnTo, New String() {mtxtFrom(intI).Text.Trim, mtxtTo(intI).Text.Trim}, New String() {mtxtFrom(intI).Text.Trim})
             Dim lngValue(1) As Long
 
