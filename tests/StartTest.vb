@@ -35,6 +35,7 @@ Public Class StartTest
         gFrm集計明細.mintTENPO_Free_MAX = 1
         gFrm集計明細.mudtTENPO_SET = New Integer() {1}
         gblnItemTenpo = True
+        gblnAllTenpo = False
         gdtbMain.Clear()
 
         Assert.True(gfrmMain.Fncテーブル初期設定())
