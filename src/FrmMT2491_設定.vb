@@ -19,7 +19,7 @@ Public Class FrmMT2491_設定
         Me.Text = "設定"
         Me.ClientSize = New Size(420, 120)
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
-        Me.StartPosition = FormStartPosition.CenterParent
+        Me.StartPosition = FormStartPosition.CenterScreen
 
         '//プリンター一覧（空白は通常使うプリンター）
         mcmbPrinter.Items.Add("")

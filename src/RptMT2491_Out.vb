@@ -456,7 +456,7 @@ Public Class RptMT2491_Out
                             End If
                             .Rows.Add(drRowSearch)
                         End If
-                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 10 Then
+                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 11 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
                             drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY

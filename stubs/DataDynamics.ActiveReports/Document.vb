@@ -90,12 +90,15 @@ Namespace DataDynamics.ActiveReports.Document
         Public ReadOnly Printer As New Printer
 
         ''' <summary>
-        ''' Prints every page, landscape, on Printer.
+        ''' Prints every page, as an image, landscape, on Printer.
         ''' </summary>
         Public Sub Print()
             Dim intPage As Integer = 0
             Dim hdlPage As PrintPageEventHandler = Sub(sender As Object, e As PrintPageEventArgs)
-                                                       Pages(intPage).Draw(e.Graphics)
+                                                       Using bmp As Bitmap = Pages(intPage).ToImage(200)
+                                                           e.Graphics.PageUnit = GraphicsUnit.Inch
+                                                           e.Graphics.DrawImage(bmp, 0, 0, Pages(intPage).Width, Pages(intPage).Height)
+                                                       End Using
                                                        intPage += 1
                                                        e.HasMorePages = intPage < Pages.Count
                                                    End Sub
