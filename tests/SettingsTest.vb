@@ -1,0 +1,61 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports MT2491
+
+''' <summary>
+''' Key 17: the settings form keeps the report's printer in the screen definition and in
+''' gstrPrinterNm.
+''' </summary>
+Public Class SettingsTest
+
+    Public Sub New()
+        subStart()
+    End Sub
+
+    ''' <summary>
+    ''' Presses Shift+F5, picks strPrinter in the form that it opens, and presses OK or キャンセル.
+    ''' </summary>
+    Private Sub subSettings(ByVal strPrinter As String, ByVal blnOK As Boolean)
+        Dim tmr As New Timer With {.Interval = 200}
+        AddHandler tmr.Tick, Sub()
+                                 Dim frm As FrmMT2491_設定 = Application.OpenForms.OfType(Of FrmMT2491_設定).FirstOrDefault
+                                 If frm Is Nothing OrElse Not frm.Visible Then Exit Sub
+                                 tmr.Stop()
+                                 frm.Controls.OfType(Of ComboBox).First.SelectedItem = strPrinter
+                                 CType(If(blnOK, frm.AcceptButton, frm.CancelButton), Button).PerformClick()
+                             End Sub
+        tmr.Start()
+        subKey(Keys.F5 Or Keys.Shift)
+        tmr.Dispose()
+    End Sub
+
+    Private Function fncFile() As String
+        Return File.ReadAllText(gstrAPL_PATH + gFrmプリント範囲.mstr画面定義_File, Text.Encoding.GetEncoding("Shift_JIS"))
+    End Function
+
+    Private Shared Function fncPrinter(ByVal strXml As String) As String
+        Return Regex.Match(strXml, "<Xmlプリンター>(.*)</Xmlプリンター>|<Xmlプリンター />").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub OK_SavesThePrinterToTheDefinitionAndForF6_CancelLeavesBoth()
+        Dim strBefore As String = fncFile()
+        gstrPrinterNm = "試験プリンター"
+        Try
+            subSettings("試験プリンター", True)
+            Assert.Equal("試験プリンター", fncPrinter(fncFile()))
+            Assert.Equal(Regex.Replace(strBefore, "<Xmlプリンター.*", ""), Regex.Replace(fncFile(), "<Xmlプリンター.*", ""))
+
+            subSettings("", False)
+            Assert.Equal("試験プリンター", gstrPrinterNm)
+            Assert.Equal("試験プリンター", fncPrinter(fncFile()))
+
+            subSettings("", True)
+            Assert.Equal("", gstrPrinterNm)
+            Assert.Equal("", fncPrinter(fncFile()))
+        Finally
+            gstrPrinterNm = ""
+        End Try
+    End Sub
+
+End Class
