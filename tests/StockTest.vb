@@ -8,10 +8,6 @@ Public Class StockTest
 
     Public Sub New()
         subStart()
-        gFrmプリント範囲.txt日付From.Text = "2026/12/16"
-        gFrmプリント範囲.chk1_1.Checked = True
-        gFrmプリント範囲.chk1_2.Checked = True
-        gFrmプリント範囲.rbn1_2.Checked = False
     End Sub
 
     ''' <summary>

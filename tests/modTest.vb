@@ -42,7 +42,19 @@ Friend Module modTest
     Friend gstrShown As New List(Of String)
     Friend gblnClosedByF1 As Boolean
 
+    ''' <summary>
+    ''' Starts the program once, then sets the dialog's conditions to the seed's: base date
+    ''' 2026/12/16, both store boxes ticked, zero stock left out.
+    ''' </summary>
     Friend Sub subStart()
+        subStart_Once()
+        gFrmプリント範囲.txt日付From.Text = "2026/12/16"
+        gFrmプリント範囲.chk1_1.Checked = True
+        gFrmプリント範囲.chk1_2.Checked = True
+        gFrmプリント範囲.rbn1_2.Checked = False
+    End Sub
+
+    Private Sub subStart_Once()
         If gfrmMain IsNot Nothing Then Exit Sub
         subExec(C_SEED)
         gfrmMain = New mFrmMT2491
@@ -96,19 +108,16 @@ Friend Module modTest
         Return GetType(mFrmMT2491).GetMethod(strName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(gfrmMain, objArgs)
     End Function
 
-    Private mobjCommDB As clsCommDB.mclsCommDB
-
     ''' <summary>
-    ''' Runs SQL on a connection of its own, made from the program's settings file.
+    ''' Runs SQL on a connection of its own, to the database of the program's settings file.
     ''' </summary>
     Friend Sub subExec(ByVal strSQL As String)
-        If mobjCommDB Is Nothing Then
-            mobjCommDB = New clsCommDB.mclsCommDB With {.mstrPATH = Application.StartupPath}
-            mobjCommDB.pfc共通開始(Nothing)
-            mobjCommDB.pfcDBOpen()
-        End If
-        Dim DB_COM As New OracleCommand(strSQL, mobjCommDB.mcnnMate)
-        DB_COM.ExecuteNonQuery()
+        Dim objCommDB As New clsCommDB.mclsCommDB With {.mstrPATH = Application.StartupPath}
+        objCommDB.pfc共通開始(Nothing)
+        Using cnn As New Npgsql.NpgsqlConnection(objCommDB.Xml初期設定.Xmlオラクル), cmd As New Npgsql.NpgsqlCommand(strSQL, cnn)
+            cnn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
 End Module

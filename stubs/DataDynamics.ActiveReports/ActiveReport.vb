@@ -42,10 +42,9 @@ Namespace DataDynamics.ActiveReports
         Inherits Label
         Public SummaryRunning As SummaryRunning = SummaryRunning.None
         ''' <summary>
-        ''' None, SubTotal (the sum of DataField over SummaryGroup) or PageCount.
+        ''' None, SubTotal (the sum of DataField over the group) or PageCount.
         ''' </summary>
         Public SummaryType As String = "None"
-        Public SummaryGroup As String = ""
         Public OutputFormat As String = ""
     End Class
 

@@ -151,12 +151,6 @@ Namespace DataDynamics.ActiveReports.Viewer
             End Set
         End Property
 
-        Public ReadOnly Property CurrentPage() As Integer
-            Get
-                Return mintPage
-            End Get
-        End Property
-
         Private Sub subShow(ByVal intPage As Integer)
             If mDocument Is Nothing OrElse intPage < 0 OrElse intPage >= mDocument.Pages.Count Then Exit Sub
             mintPage = intPage

@@ -2,34 +2,29 @@
 '* Stand-in for the common master pickers: each lists its master's codes and names under the
 '* company, with a tick for each, for an item whose flag is 10 or 11.
 '*******************************************************************************************
-Imports clsCommDB
-
 Namespace Frmプリント範囲
 
     Public Structure 店舗選択項目
         Dim intCd As Integer
-        Dim strNm As String
         Dim blnTSEL As Boolean
     End Structure
 
     Public Structure 部門選択項目
         Dim intCd As Integer
-        Dim strNm As String
         Dim blnBSEL As Boolean
     End Structure
 
     Public Structure 選択項目
         Dim intCd As Integer
-        Dim strNm As String
         Dim blnSEL As Boolean
     End Structure
 
     Public MustInherit Class frmマスター選択
         Inherits Form
 
-        Protected ReadOnly mclbList As New CheckedListBox With {.CheckOnClick = True}
+        Private ReadOnly mclbList As New CheckedListBox With {.CheckOnClick = True}
         Private ReadOnly mstrTable As String
-        Protected mintCount As Integer = -1
+        Private mintCd() As Integer
 
         Protected Sub New(ByVal strTable As String, ByVal strTitle As String)
             mstrTable = strTable
@@ -47,25 +42,26 @@ Namespace Frmプリント範囲
         ''' Reads the master list once, then shows it; the ticks are kept on OK.
         ''' </summary>
         Public Sub subSelect(ByVal cnn As OracleConnection, ByVal intKaisya As Integer)
-            If mintCount < 0 Then
+            If mintCd Is Nothing Then
+                Dim lstCd As New List(Of Integer)
                 Dim DB_COM As New OracleCommand("SELECT CD, NM FROM " & mstrTable & " WHERE KAISYA = :KAISYA ORDER BY CD", cnn)
                 DB_COM.Parameters.Add(New OracleParameter("KAISYA", intKaisya))
                 Using DB_READER As OracleDataReader = DB_COM.ExecuteReader()
                     Do While DB_READER.Read()
+                        lstCd.Add(CInt(DB_READER.GetValue(0)))
                         mclbList.Items.Add(Format(DB_READER.GetValue(0), "#####0") & " " & If(DB_READER.IsDBNull(1), "", DB_READER.GetValue(1).ToString))
-                        subAdd(mclbList.Items.Count - 1, CInt(DB_READER.GetValue(0)), If(DB_READER.IsDBNull(1), "", DB_READER.GetValue(1).ToString))
                     Loop
                 End Using
-                mintCount = mclbList.Items.Count
+                mintCd = lstCd.ToArray
             End If
             Me.ShowDialog()
-            For intI As Integer = 0 To mintCount - 1
-                subTick(intI, mclbList.GetItemChecked(intI))
-            Next
+            subSet(mintCd, Enumerable.Range(0, mintCd.Length).Select(Function(intI) mclbList.GetItemChecked(intI)).ToArray)
         End Sub
 
-        Protected MustOverride Sub subAdd(ByVal intI As Integer, ByVal intCd As Integer, ByVal strNm As String)
-        Protected MustOverride Sub subTick(ByVal intI As Integer, ByVal blnOn As Boolean)
+        ''' <summary>
+        ''' Keeps the codes and their ticks in the picker's own list.
+        ''' </summary>
+        Protected MustOverride Sub subSet(ByVal intCd() As Integer, ByVal blnSel() As Boolean)
     End Class
 
     Public Class frm店舗選択
@@ -77,15 +73,9 @@ Namespace Frmプリント範囲
             MyBase.New("TENPO", "店舗選択")
         End Sub
 
-        Protected Overrides Sub subAdd(ByVal intI As Integer, ByVal intCd As Integer, ByVal strNm As String)
-            ReDim Preserve mudtTENPO_SET(intI)
-            mudtTENPO_SET(intI).intCd = intCd
-            mudtTENPO_SET(intI).strNm = strNm
-            mintTenpo_Max = intI + 1
-        End Sub
-
-        Protected Overrides Sub subTick(ByVal intI As Integer, ByVal blnOn As Boolean)
-            mudtTENPO_SET(intI).blnTSEL = blnOn
+        Protected Overrides Sub subSet(ByVal intCd() As Integer, ByVal blnSel() As Boolean)
+            mintTenpo_Max = intCd.Length
+            mudtTENPO_SET = intCd.Select(Function(intC, intI) New 店舗選択項目 With {.intCd = intC, .blnTSEL = blnSel(intI)}).ToArray
         End Sub
     End Class
 
@@ -98,15 +88,9 @@ Namespace Frmプリント範囲
             MyBase.New("BUMON", "部門選択")
         End Sub
 
-        Protected Overrides Sub subAdd(ByVal intI As Integer, ByVal intCd As Integer, ByVal strNm As String)
-            ReDim Preserve mudtBUMON_SET(intI)
-            mudtBUMON_SET(intI).intCd = intCd
-            mudtBUMON_SET(intI).strNm = strNm
-            mintBumon_Max = intI + 1
-        End Sub
-
-        Protected Overrides Sub subTick(ByVal intI As Integer, ByVal blnOn As Boolean)
-            mudtBUMON_SET(intI).blnBSEL = blnOn
+        Protected Overrides Sub subSet(ByVal intCd() As Integer, ByVal blnSel() As Boolean)
+            mintBumon_Max = intCd.Length
+            mudtBUMON_SET = intCd.Select(Function(intC, intI) New 部門選択項目 With {.intCd = intC, .blnBSEL = blnSel(intI)}).ToArray
         End Sub
     End Class
 
@@ -119,15 +103,9 @@ Namespace Frmプリント範囲
             MyBase.New("SIIRE", "仕入先選択")
         End Sub
 
-        Protected Overrides Sub subAdd(ByVal intI As Integer, ByVal intCd As Integer, ByVal strNm As String)
-            ReDim Preserve mudtSiire_SET(intI)
-            mudtSiire_SET(intI).intCd = intCd
-            mudtSiire_SET(intI).strNm = strNm
-            mintSiire_Max = intI + 1
-        End Sub
-
-        Protected Overrides Sub subTick(ByVal intI As Integer, ByVal blnOn As Boolean)
-            mudtSiire_SET(intI).blnSEL = blnOn
+        Protected Overrides Sub subSet(ByVal intCd() As Integer, ByVal blnSel() As Boolean)
+            mintSiire_Max = intCd.Length
+            mudtSiire_SET = intCd.Select(Function(intC, intI) New 選択項目 With {.intCd = intC, .blnSEL = blnSel(intI)}).ToArray
         End Sub
     End Class
 
@@ -140,15 +118,9 @@ Namespace Frmプリント範囲
             MyBase.New("MAKER", "メーカー選択")
         End Sub
 
-        Protected Overrides Sub subAdd(ByVal intI As Integer, ByVal intCd As Integer, ByVal strNm As String)
-            ReDim Preserve mudtmaker_SET(intI)
-            mudtmaker_SET(intI).intCd = intCd
-            mudtmaker_SET(intI).strNm = strNm
-            mintmaker_Max = intI + 1
-        End Sub
-
-        Protected Overrides Sub subTick(ByVal intI As Integer, ByVal blnOn As Boolean)
-            mudtmaker_SET(intI).blnSEL = blnOn
+        Protected Overrides Sub subSet(ByVal intCd() As Integer, ByVal blnSel() As Boolean)
+            mintmaker_Max = intCd.Length
+            mudtmaker_SET = intCd.Select(Function(intC, intI) New 選択項目 With {.intCd = intC, .blnSEL = blnSel(intI)}).ToArray
         End Sub
     End Class
 

@@ -9,7 +9,6 @@ Imports Npgsql
 Namespace System.Data.OracleClient
 
     Public NotInheritable Class OracleConnection
-        Implements IDisposable
 
         Friend ReadOnly mcnnPg As New NpgsqlConnection
 
@@ -42,10 +41,6 @@ Namespace System.Data.OracleClient
         Public Sub Close()
             mcnnPg.Close()
         End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            mcnnPg.Dispose()
-        End Sub
     End Class
 
     Public NotInheritable Class OracleParameter
@@ -59,7 +54,6 @@ Namespace System.Data.OracleClient
     End Class
 
     Public NotInheritable Class OracleCommand
-        Implements IDisposable
 
         Public CommandText As String
         Public Connection As OracleConnection
@@ -91,20 +85,11 @@ Namespace System.Data.OracleClient
             Return New OracleDataReader(fncPgCommand().ExecuteReader())
         End Function
 
-        Public Function ExecuteNonQuery() As Integer
-            Using cmd As NpgsqlCommand = fncPgCommand()
-                Return cmd.ExecuteNonQuery()
-            End Using
-        End Function
-
         Public Function ExecuteScalar() As Object
             Using cmd As NpgsqlCommand = fncPgCommand()
                 Return cmd.ExecuteScalar()
             End Using
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
 
         '---------------------------------------------------------------------------------------
         ' Rewrites "FROM a X, b Y WHERE ... AND Y.c(+) = X.c ..." into

@@ -45,7 +45,7 @@ Namespace clsCommDB
 
     Public Class mclsCommDB
 
-        Public Const C_初期設定_File As String = "\INI\data.xml"
+        Private Const C_初期設定_File As String = "\INI\data.xml"
 
         Public mstrPATH As String
         Public Xml初期設定 As Xml初期設定Data

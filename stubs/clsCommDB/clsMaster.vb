@@ -23,10 +23,11 @@ Namespace clsCommDB
         End Function
 
         ''' <summary>
-        ''' Looks NM up by KAISYA and CD in one master table.
+        ''' Looks NM up by KAISYA and a key column (CD unless named) in one master table.
         ''' </summary>
-        Friend Function fncName_Get(ByVal cnn As OracleConnection, ByVal strTable As String, ByVal intKaisya As Integer, ByVal lngCd As Long, ByRef strName As String) As Boolean
-            Dim objRow() As Object = fncRead(cnn, "SELECT NM FROM " & strTable & " WHERE KAISYA = :P0 AND CD = :P1", intKaisya, lngCd)
+        Friend Function fncName_Get(ByVal cnn As OracleConnection, ByVal strTable As String, ByVal intKaisya As Integer, ByVal objCd As Object, ByRef strName As String,
+                                    Optional ByVal strKey As String = "CD") As Boolean
+            Dim objRow() As Object = fncRead(cnn, "SELECT NM FROM " & strTable & " WHERE KAISYA = :P0 AND " & strKey & " = :P1 ORDER BY 1", intKaisya, objCd)
             strName = ""
             If objRow Is Nothing Then Return False
             strName = If(IsDBNull(objRow(0)), "", CStr(objRow(0)))
@@ -103,11 +104,7 @@ Namespace clsHINBAN
         ''' Looks the product number up under the company, whatever its maker.
         ''' </summary>
         Public Function Fnc品番_Check_2() As Boolean
-            Dim objRow() As Object = fncRead(mcnnMate, "SELECT NM FROM HINBAN WHERE KAISYA = :P0 AND HINBAN = :P1 ORDER BY MAKER", mintKAISYA, mstrHINBAN)
-            mstrHINBAN_NM = ""
-            If objRow Is Nothing Then Return False
-            mstrHINBAN_NM = If(IsDBNull(objRow(0)), "", CStr(objRow(0)))
-            Return True
+            Return fncName_Get(mcnnMate, "HINBAN", mintKAISYA, mstrHINBAN, mstrHINBAN_NM, "HINBAN")
         End Function
     End Class
 End Namespace
