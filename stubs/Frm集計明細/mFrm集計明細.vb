@@ -163,7 +163,7 @@ Namespace Frm集計明細
         Private Sub subQuery_Error(ByVal ex As Exception)
             gblnCancel = True
             gudtOutTable_1 = New DataTable
-            If gobjCommDB IsNot Nothing Then gobjCommDB.psbログ出力ERR("Frm集計明細", mDB_COM.CommandText, ex)
+            gobjCommDB.psbログ出力ERR("Frm集計明細", mDB_COM.CommandText, ex)
             MsgBox("在庫の集計に失敗しました。" + vbCrLf + ex.Message)
         End Sub
 

@@ -97,7 +97,7 @@ Namespace System.Data.OracleClient
         ' columns carry (+) leaves the FROM list and takes those conditions, marker removed, as
         ' its ON; the other tables stay and join by CROSS JOIN. SQL without (+) is unchanged.
         '---------------------------------------------------------------------------------------
-        Public Shared Function fncOuterJoin(ByVal strSQL As String) As String
+        Private Shared Function fncOuterJoin(ByVal strSQL As String) As String
             If strSQL Is Nothing OrElse Not strSQL.Contains("(+)") Then Return strSQL
 
             Dim mFrom As Match = Regex.Match(strSQL, "\bFROM\b(?<from>.*?)\bWHERE\b(?<where>.*?)(?<tail>\bGROUP\s+BY\b.*|\bORDER\s+BY\b.*|$)", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
