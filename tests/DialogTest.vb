@@ -59,8 +59,8 @@ Public Class DialogTest
     Public Sub StorePicker_TicksReachTheAggregationsStoreList()
         gudt項目Data(1).mintFlag = 10
         Try
-            subWhenShown(gFrmプリント範囲, Sub()
-                                              subWhenShown(gFrmプリント範囲.gFrm店舗選択, Sub()
+            subWhenShown(Function() gFrmプリント範囲, Sub()
+                                              subWhenShown(Function() gFrmプリント範囲.gFrm店舗選択, Sub()
                                                                                       gFrmプリント範囲.gFrm店舗選択.Controls.OfType(Of CheckedListBox).First.SetItemChecked(1, True)
                                                                                       gFrmプリント範囲.gFrm店舗選択.AcceptButton.PerformClick()
                                                                                   End Sub)

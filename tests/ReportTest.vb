@@ -40,7 +40,7 @@ Public Class ReportTest
         fncCall("subプリント実行処理")
         gintPrintType = intType
         If intType = 1 Then
-            subWhenShown(frm, Sub()
+            subWhenShown(Function() frm, Sub()
                                   doc = CType(GetType(mFrmRptPrint).GetField("mViewer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), DataDynamics.ActiveReports.Viewer.Viewer).Document
                                   frm.Close()
                               End Sub)

@@ -16,17 +16,13 @@ Public Class SettingsTest
     ''' Presses Shift+F5, picks strPrinter in the form that it opens, and presses OK or キャンセル.
     ''' </summary>
     Private Sub subSettings(ByVal strPrinter As String, ByVal blnOK As Boolean)
-        Dim tmr As New Timer With {.Interval = 200}
-        AddHandler tmr.Tick, Sub()
-                                 Dim frm As FrmMT2491_設定 = Application.OpenForms.OfType(Of FrmMT2491_設定).FirstOrDefault
-                                 If frm Is Nothing OrElse Not frm.Visible Then Exit Sub
-                                 tmr.Stop()
-                                 frm.Controls.OfType(Of ComboBox).First.SelectedItem = strPrinter
-                                 CType(If(blnOK, frm.AcceptButton, frm.CancelButton), Button).PerformClick()
-                             End Sub
-        tmr.Start()
+        Dim fncForm As Func(Of Form) = Function() Application.OpenForms.OfType(Of FrmMT2491_設定).FirstOrDefault
+        subWhenShown(fncForm, Sub()
+                                  Dim frm As Form = fncForm()
+                                  frm.Controls.OfType(Of ComboBox).First.SelectedItem = strPrinter
+                                  CType(If(blnOK, frm.AcceptButton, frm.CancelButton), Button).PerformClick()
+                              End Sub)
         subKey(Keys.F5 Or Keys.Shift)
-        tmr.Dispose()
     End Sub
 
     Private Function fncFile() As String

@@ -59,7 +59,7 @@ Friend Module modTest
         subExec(C_SEED)
         gfrmMain = New mFrmMT2491
         fncCall("mFrmMT2491_Load", Nothing, EventArgs.Empty)
-        subWhenShown(gFrmプリント範囲, Sub()
+        subWhenShown(Function() gFrmプリント範囲, Sub()
                                           subNote()
                                           subKey(Keys.F1)
                                       End Sub)
@@ -81,13 +81,14 @@ Friend Module modTest
     End Sub
 
     ''' <summary>
-    ''' Runs subDo once frm is on the screen, from a timer of the same thread, so that a modal
-    ''' form can be worked while it is open.
+    ''' Runs subDo once the form that fncForm gives is on the screen, from a timer of the same
+    ''' thread, so that a modal form can be worked while it is open.
     ''' </summary>
-    Friend Sub subWhenShown(ByVal frm As Form, ByVal subDo As Action)
+    Friend Sub subWhenShown(ByVal fncForm As Func(Of Form), ByVal subDo As Action)
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
-                                 If Not frm.Visible Then Exit Sub
+                                 Dim frm As Form = fncForm()
+                                 If frm Is Nothing OrElse Not frm.Visible Then Exit Sub
                                  tmr.Stop()
                                  subDo()
                              End Sub
