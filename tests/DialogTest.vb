@@ -80,6 +80,37 @@ Public Class DialogTest
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ProcessingStore_HidesTheStoreToBox_AndStartsInTheBaseDate()
+        Dim blnToShown As Boolean = True
+        Dim int範囲 As Integer
+        Dim blnDateFocused As Boolean
+        Dim intSelected As Integer
+        gintIni処理店舗 = 11
+        gobjCommDB.Xml初期設定.Xml処理店舗 = "11"
+        Try
+            subWhenShown(Function() gFrmプリント範囲, Sub()
+                                              blnToShown = gFrmプリント範囲.txt店舗To.Visible
+                                              int範囲 = gFrmプリント範囲.Controls.OfType(Of Label).Count(Function(lbl) lbl.Visible AndAlso lbl.Text = "～")
+                                              blnDateFocused = gFrmプリント範囲.txt日付From.Focused
+                                              intSelected = gFrmプリント範囲.txt日付From.SelectionLength
+                                              gFrmプリント範囲.Close()
+                                          End Sub)
+            gFrmプリント範囲.ShowDialog()
+
+            Assert.False(blnToShown)
+            Assert.Equal(5, int範囲)
+            Assert.True(blnDateFocused)
+            Assert.Equal(Len("2026/12/16"), intSelected)
+        Finally
+            gintIni処理店舗 = 99999
+            gobjCommDB.Xml初期設定.Xml処理店舗 = "99999"
+            gudt項目Data(1).mintToTxtFlag = 1
+            gFrmプリント範囲.txt店舗From.Enabled = True
+            gFrmプリント範囲.txt店舗From.Text = "0"
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Leaves a box, as the cursor does.
     ''' </summary>

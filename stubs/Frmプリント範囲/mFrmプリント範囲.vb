@@ -139,6 +139,7 @@ Namespace Frmプリント範囲
         Private ReadOnly mintItem() As Integer = {1, 3, 5, 6, 7, 8, 16}
         Private ReadOnly mtxtFrom(16) As NNsTextBox.NnsTextBox
         Private ReadOnly mtxtTo(16) As NNsTextBox.NnsTextBox
+        Private ReadOnly mlbl範囲(16) As Label
         Private ReadOnly mfrm選択(16) As frmマスター選択
 
         Private ReadOnly mblnFkey(24) As Boolean
@@ -171,6 +172,8 @@ Namespace Frmプリント範囲
                     AddHandler txt.Leave, Sub() fnc入力チェック()
                     Me.Controls.Add(txt)
                 Next
+                mlbl範囲(intI) = New Label With {.Text = "～", .AutoSize = True, .Visible = False}
+                Me.Controls.Add(mlbl範囲(intI))
             Next
 
             For intG As Integer = 1 To 3
@@ -266,10 +269,7 @@ Namespace Frmプリント範囲
                 mtxtFrom(intI).TabIndex = .mintIndex * 2
                 mtxtTo(intI).TabIndex = .mintIndex * 2 + 1
                 mtxtFrom(intI).Visible = True
-                mtxtTo(intI).Visible = (.mintToTxtFlag = 1)
-                If mtxtTo(intI).Visible Then
-                    Me.Controls.Add(New Label With {.Text = "～", .Location = New Point(mtxtFrom(intI).Right + 8, mtxtFrom(intI).Top + 3), .AutoSize = True})
-                End If
+                mlbl範囲(intI).Location = New Point(mtxtFrom(intI).Right + 8, mtxtFrom(intI).Top + 3)
 
                 If intI = C_品番 Then
                     mtxtFrom(intI).Text = .mstrInitFrom.Trim
@@ -310,6 +310,23 @@ Namespace Frmプリント範囲
         Protected Overrides Sub OnShown(ByVal e As EventArgs)
             MyBase.OnShown(e)
             RaiseEvent Frmプリント範囲_ShownGo()
+            '//ShownGo の変更（mintToTxtFlag）を反映し、タブ順で最初の入力できる項目へ
+            subTo_Disp()
+            Dim txtFirst As NNsTextBox.NnsTextBox = mintItem.SelectMany(Function(intI As Integer) {mtxtFrom(intI), mtxtTo(intI)}) _
+                .Where(Function(txt) txt.Visible AndAlso txt.Enabled).OrderBy(Function(txt) txt.TabIndex).FirstOrDefault
+            If txtFirst IsNot Nothing Then txtFirst.Focus()
+        End Sub
+
+        ''' <summary>
+        ''' Each laid-out item's To box, with its ～, shows where its mintToTxtFlag is 1.
+        ''' </summary>
+        Private Sub subTo_Disp()
+            For Each intI As Integer In mintItem
+                If gudt項目Data(intI).mintFlag = 1 Then
+                    mtxtTo(intI).Visible = (gudt項目Data(intI).mintToTxtFlag = 1)
+                    mlbl範囲(intI).Visible = mtxtTo(intI).Visible
+                End If
+            Next
         End Sub
 
         '---------------------------------------------------------------------------------------
