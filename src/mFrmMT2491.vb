@@ -1707,7 +1707,7 @@ Public Class mFrmMT2491
     ''' write a PDF.
     ''' </summary>
     Private Sub gFrmプリント範囲_Out(ByVal e As Integer)
-        ' A fresh print form for each key press, shown at most once.
+        ' A fresh print form for each key press, shown at most once and disposed when it closes.
         Dim Frm印刷 As mFrmRptPrint = New mFrmRptPrint
         Dim intRtn As Integer
         Dim Frm As FrmMT2491_設定
@@ -1722,6 +1722,7 @@ Public Class mFrmMT2491
                     '//フォームロード
                     Frm = New FrmMT2491_設定
                     Frm.ShowDialog()
+                    Frm.Dispose()
                     Frm = Nothing
 
                     .CntFP.cntsubFP_Disp(1)
@@ -1742,6 +1743,7 @@ Public Class mFrmMT2491
                         Else
                             gintPrintType = 1
                             Frm印刷.ShowDialog()
+                            Frm印刷.Dispose()
                             Frm印刷 = Nothing
                         End If
                     End If
@@ -1753,6 +1755,7 @@ Public Class mFrmMT2491
                         Else
                             gintPrintType = 2
                             Frm印刷.ShowDialog()
+                            Frm印刷.Dispose()
                             Frm印刷 = Nothing
                         End If
                     End If
@@ -1778,6 +1781,7 @@ Public Class mFrmMT2491
                             If intRtn = 0 Then
                                 gintPrintType = 3
                                 Frm印刷.ShowDialog()
+                                Frm印刷.Dispose()
                                 Frm印刷 = Nothing
                             End If
                         End If
@@ -2260,8 +2264,8 @@ Public Class mFrmMT2491
         ' Loads every product, colour and size combination of the selected stores from the product
         ' master and feeds it into gdtbMain as type 1 rows. This way combinations with no stock
         ' movement still get a row, names and a price. It must run after sub集計明細_共通項目作成, which
-        ' sets the filters read here, and before the aggregated rows are merged. It returns False
-        ' after logging the SQL when the query throws.
+        ' sets the filters read here, and before the aggregated rows are merged. When the query
+        ' throws, it logs the SQL with the error, shows the error and returns False.
         Dim str初期SQL As String = ""
         Dim DB_COM As New System.Data.OracleClient.OracleCommand
         Dim DB_READER As System.Data.OracleClient.OracleDataReader = Nothing
@@ -2450,7 +2454,8 @@ Public Class mFrmMT2491
             DB_DTable.Load(DB_READER, LoadOption.OverwriteChanges)
 
         Catch oExcept As Exception
-            gobjCommDB.psbログ出力ERR(gstrPGMID, str初期SQL, Nothing)
+            gobjCommDB.psbログ出力ERR(gstrPGMID, str初期SQL, oExcept)
+            MsgBox("品番別在庫データの取得に失敗しました。" & ControlChars.CrLf & oExcept.Message)
             ERR_FLG = False
         End Try
 
