@@ -415,53 +415,53 @@ Public Class mFrmMT2491
             .CntFP.mcntFP_Init()
 
             .CntFP.mcntFPintF_FUNC(0) = True
-            .CntFP.mcntFPintF_FUNC(1) = True
-            .CntFP.mcntFPstrL_NAME(1) = "F1"
-            .CntFP.mcntFPstrB_NAME(1) = "終了"
-            .CntFP.mcntFPcolBColor(1) = Color.LightCoral
-            .CntFP.mcntFPcolFColor(1) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F終了) = True
+            .CntFP.mcntFPstrL_NAME(C_F終了) = "F1"
+            .CntFP.mcntFPstrB_NAME(C_F終了) = "終了"
+            .CntFP.mcntFPcolBColor(C_F終了) = Color.LightCoral
+            .CntFP.mcntFPcolFColor(C_F終了) = Color.Black
 
-            .CntFP.mcntFPintF_FUNC(3) = False
-            .CntFP.mcntFPstrL_NAME(3) = "F3"
-            .CntFP.mcntFPstrB_NAME(3) = "中止"
-            .CntFP.mcntFPcolBColor(3) = Color.LightPink
-            .CntFP.mcntFPcolFColor(3) = Color.Red
+            .CntFP.mcntFPintF_FUNC(C_F中止) = False
+            .CntFP.mcntFPstrL_NAME(C_F中止) = "F3"
+            .CntFP.mcntFPstrB_NAME(C_F中止) = "中止"
+            .CntFP.mcntFPcolBColor(C_F中止) = Color.LightPink
+            .CntFP.mcntFPcolFColor(C_F中止) = Color.Red
 
-            .CntFP.mcntFPintF_FUNC(5) = True
-            .CntFP.mcntFPstrL_NAME(5) = "F5"
-            .CntFP.mcntFPstrB_NAME(5) = "表示"
-            .CntFP.mcntFPcolBColor(5) = gcolB表示
-            .CntFP.mcntFPcolFColor(5) = gcolF表示
+            .CntFP.mcntFPintF_FUNC(C_F印刷) = True
+            .CntFP.mcntFPstrL_NAME(C_F印刷) = "F5"
+            .CntFP.mcntFPstrB_NAME(C_F印刷) = "表示"
+            .CntFP.mcntFPcolBColor(C_F印刷) = gcolB表示
+            .CntFP.mcntFPcolFColor(C_F印刷) = gcolF表示
 
-            .CntFP.mcntFPintF_FUNC(6) = True
-            .CntFP.mcntFPstrL_NAME(6) = "F6"
-            .CntFP.mcntFPstrB_NAME(6) = "即印字"
-            .CntFP.mcntFPcolBColor(6) = gcolB即印字
-            .CntFP.mcntFPcolFColor(6) = gcolF即印字
+            .CntFP.mcntFPintF_FUNC(C_F即印刷) = True
+            .CntFP.mcntFPstrL_NAME(C_F即印刷) = "F6"
+            .CntFP.mcntFPstrB_NAME(C_F即印刷) = "即印字"
+            .CntFP.mcntFPcolBColor(C_F即印刷) = gcolB即印字
+            .CntFP.mcntFPcolFColor(C_F即印刷) = gcolF即印字
 
-            .CntFP.mcntFPintF_FUNC(7) = True
-            .CntFP.mcntFPstrL_NAME(7) = "F7"
-            .CntFP.mcntFPstrB_NAME(7) = "ＰＤＦ"
-            .CntFP.mcntFPcolBColor(7) = gcolBＰＤＦ
-            .CntFP.mcntFPcolFColor(7) = gcolFＰＤＦ
+            .CntFP.mcntFPintF_FUNC(C_FＰＤＦ) = True
+            .CntFP.mcntFPstrL_NAME(C_FＰＤＦ) = "F7"
+            .CntFP.mcntFPstrB_NAME(C_FＰＤＦ) = "ＰＤＦ"
+            .CntFP.mcntFPcolBColor(C_FＰＤＦ) = gcolBＰＤＦ
+            .CntFP.mcntFPcolFColor(C_FＰＤＦ) = gcolFＰＤＦ
 
-            .CntFP.mcntFPintF_FUNC(8) = True
-            .CntFP.mcntFPstrL_NAME(8) = "F8"
-            .CntFP.mcntFPstrB_NAME(8) = "ＣＳＶ"
-            .CntFP.mcntFPcolBColor(8) = gcolBＣＳＶ
-            .CntFP.mcntFPcolFColor(8) = gcolFＣＳＶ
+            .CntFP.mcntFPintF_FUNC(C_FＣＳＶ) = True
+            .CntFP.mcntFPstrL_NAME(C_FＣＳＶ) = "F8"
+            .CntFP.mcntFPstrB_NAME(C_FＣＳＶ) = "ＣＳＶ"
+            .CntFP.mcntFPcolBColor(C_FＣＳＶ) = gcolBＣＳＶ
+            .CntFP.mcntFPcolFColor(C_FＣＳＶ) = gcolFＣＳＶ
 
-            .CntFP.mcntFPintF_FUNC(13) = False
-            .CntFP.mcntFPstrL_NAME(13) = "F1 "
-            .CntFP.mcntFPstrB_NAME(13) = "担当者"
-            .CntFP.mcntFPcolBColor(13) = Color.LightGray
-            .CntFP.mcntFPcolFColor(13) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F担当) = False
+            .CntFP.mcntFPstrL_NAME(C_F担当) = "F1 "
+            .CntFP.mcntFPstrB_NAME(C_F担当) = "担当者"
+            .CntFP.mcntFPcolBColor(C_F担当) = Color.LightGray
+            .CntFP.mcntFPcolFColor(C_F担当) = Color.Black
 
-            .CntFP.mcntFPintF_FUNC(17) = False
-            .CntFP.mcntFPstrL_NAME(17) = "F5 "
-            .CntFP.mcntFPstrB_NAME(17) = "設定"
-            .CntFP.mcntFPcolBColor(17) = Color.LightGray
-            .CntFP.mcntFPcolFColor(17) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F設定) = False
+            .CntFP.mcntFPstrL_NAME(C_F設定) = "F5 "
+            .CntFP.mcntFPstrB_NAME(C_F設定) = "設定"
+            .CntFP.mcntFPcolBColor(C_F設定) = Color.LightGray
+            .CntFP.mcntFPcolFColor(C_F設定) = Color.Black
 
             ' Copies the panel layout into the key switches. The lines below then turn on 3, 13
             ' and the others regardless of the panel flags.
@@ -478,16 +478,16 @@ Public Class mFrmMT2491
             .CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
             .CntHP.mcntHP_Disp()
 
-            .Fkey(1) = True                                                      ' Ｆ１ ( 終 了 )
+            .Fkey(C_F終了) = True                                                      ' Ｆ１ ( 終 了 )
 
-            .Fkey(3) = True                                                      ' Ｆ３ ( 中 止 )
-            .Fkey(5) = True                                                      ' Ｆ５ ( 表 示 )
-            .Fkey(6) = True                                                      ' Ｆ６ ( 即印字 )
-            .Fkey(7) = True                                                      ' Ｆ７ ( ＰＤＦ )
-            .Fkey(8) = True                                                      ' Ｆ８ ( ＣＳＶ )
-            .Fkey(13) = True                                                      ' Ｆ13 ( 担当者 )
+            .Fkey(C_F中止) = True                                                      ' Ｆ３ ( 中 止 )
+            .Fkey(C_F印刷) = True                                                      ' Ｆ５ ( 表 示 )
+            .Fkey(C_F即印刷) = True                                                      ' Ｆ６ ( 即印字 )
+            .Fkey(C_FＰＤＦ) = True                                                      ' Ｆ７ ( ＰＤＦ )
+            .Fkey(C_FＣＳＶ) = True                                                      ' Ｆ８ ( ＣＳＶ )
+            .Fkey(C_F担当) = True                                                      ' Ｆ13 ( 担当者 )
 
-            .Fkey(17) = Not (mblnModeASP)                                                      ' Ｆ17 ( 設定 )
+            .Fkey(C_F設定) = Not (mblnModeASP)                                                      ' Ｆ17 ( 設定 )
 
             Call .subFkey_Function()
 
@@ -1718,7 +1718,7 @@ Public Class mFrmMT2491
             .CntFP.mcntFPstrMsg = ""
             .CntFP.cntsubFP_Disp(5)
             Select Case e
-                Case 17
+                Case C_F設定
                     '//フォームロード
                     Frm = New FrmMT2491_設定
                     Frm.ShowDialog()
@@ -1727,12 +1727,12 @@ Public Class mFrmMT2491
 
                     .CntFP.cntsubFP_Disp(1)
 
-                Case 1
+                Case C_F終了
                     '//終了ボタンイベント
                     glngIni担当者 = gFrmプリント範囲.glngIni担当者
                     gFrmプリント範囲.Close()
                     Me.Close()
-                Case 5
+                Case C_F印刷
                     '//実行ボタンイベント
                     If fnc実行条件チェック() = True Then
 
@@ -1747,7 +1747,7 @@ Public Class mFrmMT2491
                             Frm印刷 = Nothing
                         End If
                     End If
-                Case 6
+                Case C_F即印刷
                     '//印刷ボタンイベント
                     If fnc実行条件チェック() = True Then
                         Call subプリント実行処理()
@@ -1759,7 +1759,7 @@ Public Class mFrmMT2491
                             Frm印刷 = Nothing
                         End If
                     End If
-                Case 7
+                Case C_FＰＤＦ
                     '//ＰＤＦ
                     If fnc実行条件チェック() = True Then
                         Call subプリント実行処理()
@@ -1786,7 +1786,7 @@ Public Class mFrmMT2491
                             End If
                         End If
                     End If
-                Case 8
+                Case C_FＣＳＶ
                     If fnc実行条件チェック() = True Then
                         Call subプリント実行処理()
                         If mdecRec_Cnt <= 0 Then
