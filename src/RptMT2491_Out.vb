@@ -328,7 +328,7 @@ Public Class RptMT2491_Out
         dtbTitle = Nothing
 
         'General.xmlから該当分類のデータだけ取得
-        Dim i As Integer = 1
+        Dim i As Integer = C_ヘッダー1
         lblH01.Text = gudt帳票ヘッダー項目Data(i).mstrHeaderNm1
         lblH02.Text = gudt帳票ヘッダー項目Data(i).mstrHeaderNm2
         lblH03.Text = gudt帳票ヘッダー項目Data(i).mstrHeaderNm3
@@ -440,7 +440,7 @@ Public Class RptMT2491_Out
             For i = 1 To 23
                 frmGetHis = gFrmプリント範囲
                 Select Case i
-                    Case 1 '店舗
+                    Case C_店舗 '店舗
                         ' A store row is added when the store item is chosen, or when one store
                         ' other than 99999 is processed. In that case To is left at its defaults,
                         ' so only From prints.
@@ -466,7 +466,7 @@ Public Class RptMT2491_Out
                             drRowSearch.Item("TOFLAG") = 0 'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
-                    Case 3 '日付
+                    Case C_日付 '日付
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
@@ -481,7 +481,7 @@ Public Class RptMT2491_Out
                             End If
                             .Rows.Add(drRowSearch)
                         End If
-                    Case 5 '分類
+                    Case C_分類 '分類
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
@@ -492,7 +492,7 @@ Public Class RptMT2491_Out
                             drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
-                    Case 6 '部門
+                    Case C_部門 '部門
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
@@ -516,7 +516,7 @@ Public Class RptMT2491_Out
                             drRowSearch.Item("TOFLAG") = 0  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
-                    Case 7 '仕入先
+                    Case C_仕入先 '仕入先
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
@@ -540,7 +540,7 @@ Public Class RptMT2491_Out
                             .Rows.Add(drRowSearch)
                         End If
 
-                    Case 8 'メーカー
+                    Case C_メーカー 'メーカー
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
@@ -564,7 +564,7 @@ Public Class RptMT2491_Out
                             .Rows.Add(drRowSearch)
                         End If
                         'カスタム検索
-                    Case 16 '商品
+                    Case C_品番 '商品
                         If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow

@@ -339,7 +339,7 @@ Public Class mFrmMT2491
 
 
         If gintIni処理店舗 <> 99999 Then
-            gFrmプリント範囲.gudt項目Data(1).mintToTxtFlag = 0
+            gFrmプリント範囲.gudt項目Data(C_店舗).mintToTxtFlag = 0
             gFrmプリント範囲.txt日付From.SelectAll()
         End If
 
@@ -494,16 +494,16 @@ Public Class mFrmMT2491
             ' In all-store mode both individual stores and the store total are ticked; otherwise
             ' only individual stores.
             If gintIni処理店舗 = 99999 Then
-                .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
-                .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm1_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm2_Chk = True
             Else
-                .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
-                .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = False
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm1_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm2_Chk = False
             End If
 
             ' Radio 1 button 1 is 出力しない, so zero rows are hidden by default.
-            .gudtラジオボックス項目Data(1).mblnchkNm1_Chk = True
-            .gudtラジオボックス項目Data(2).mblnchkNm1_Chk = False
+            .gudtラジオボックス項目Data(C_ラジオ1).mblnchkNm1_Chk = True
+            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm1_Chk = False
 
             Call subCommand_処理()
 
@@ -652,81 +652,81 @@ Public Class mFrmMT2491
 
         'コード変更
         strData = Split(mXml画面定義.Xml店舗, ",")
-        Call sub各項目定義変換処理(strData, 1)
+        Call sub各項目定義変換処理(strData, C_店舗)
         strData = Split(mXml画面定義.Xml年月, ",")
-        Call sub各項目定義変換処理(strData, 2)
+        Call sub各項目定義変換処理(strData, C_年月)
         strData = Split(mXml画面定義.Xml日付, ",")
-        Call sub各項目定義変換処理(strData, 3)
+        Call sub各項目定義変換処理(strData, C_日付)
         strData = Split(mXml画面定義.Xml大分類, ",")
-        Call sub各項目定義変換処理(strData, 4)
+        Call sub各項目定義変換処理(strData, C_大分)
         strData = Split(mXml画面定義.Xml分類, ",")
-        Call sub各項目定義変換処理(strData, 5)
+        Call sub各項目定義変換処理(strData, C_分類)
         strData = Split(mXml画面定義.Xml部門, ",")
-        Call sub各項目定義変換処理(strData, 6)
+        Call sub各項目定義変換処理(strData, C_部門)
         strData = Split(mXml画面定義.Xml仕入先, ",")
-        Call sub各項目定義変換処理(strData, 7)
+        Call sub各項目定義変換処理(strData, C_仕入先)
         strData = Split(mXml画面定義.Xmlメーカー, ",")
-        Call sub各項目定義変換処理(strData, 8)
+        Call sub各項目定義変換処理(strData, C_メーカー)
         strData = Split(mXml画面定義.Xml商品, ",")
-        Call sub各項目定義変換処理(strData, 9)
+        Call sub各項目定義変換処理(strData, C_商品)
         strData = Split(mXml画面定義.Xml得意先, ",")
-        Call sub各項目定義変換処理(strData, 10)
+        Call sub各項目定義変換処理(strData, C_得意先)
         strData = Split(mXml画面定義.Xml担当者, ",")
-        Call sub各項目定義変換処理(strData, 11)
+        Call sub各項目定義変換処理(strData, C_担当者)
         strData = Split(mXml画面定義.Xmlクラス, ",")
-        Call sub各項目定義変換処理(strData, 12)
+        Call sub各項目定義変換処理(strData, C_クラス)
         strData = Split(mXml画面定義.Xml委託, ",")
-        Call sub各項目定義変換処理(strData, 13)
+        Call sub各項目定義変換処理(strData, C_委託)
         strData = Split(mXml画面定義.Xmlレポート, ",")
-        Call sub各項目定義変換処理(strData, 14)
+        Call sub各項目定義変換処理(strData, C_レポート)
         strData = Split(mXml画面定義.Xmlレジ, ",")
-        Call sub各項目定義変換処理(strData, 15)
+        Call sub各項目定義変換処理(strData, C_レジ)
         strData = Split(mXml画面定義.Xml品番, ",")
-        Call sub各項目定義変換処理(strData, 16)
+        Call sub各項目定義変換処理(strData, C_品番)
         strData = Split(mXml画面定義.Xmlカラー, ",")
-        Call sub各項目定義変換処理(strData, 17)
+        Call sub各項目定義変換処理(strData, C_カラー)
         strData = Split(mXml画面定義.Xmlサイズ, ",")
-        Call sub各項目定義変換処理(strData, 18)
+        Call sub各項目定義変換処理(strData, C_サイズ)
         strData = Split(mXml画面定義.Xml季節, ",")
-        Call sub各項目定義変換処理(strData, 19)
+        Call sub各項目定義変換処理(strData, C_季節)
         strData = Split(mXml画面定義.Xml年月日, ",")
-        Call sub各項目定義変換処理(strData, 20)
+        Call sub各項目定義変換処理(strData, C_年月日)
         strData = Split(mXml画面定義.Xml年月日２, ",")
-        Call sub各項目定義変換処理(strData, 21)
+        Call sub各項目定義変換処理(strData, C_年月日２)
         strData = Split(mXml画面定義.Xml年月日３, ",")
-        Call sub各項目定義変換処理(strData, 22)
+        Call sub各項目定義変換処理(strData, C_年月日３)
         strData = Split(mXml画面定義.Xml年月日４, ",")
-        Call sub各項目定義変換処理(strData, 23)
+        Call sub各項目定義変換処理(strData, C_年月日４)
         strData = Split(mXml画面定義.Xml年月日５, ",")
-        Call sub各項目定義変換処理(strData, 24)
+        Call sub各項目定義変換処理(strData, C_年月日５)
 
         strData = Split(mXml画面定義.Xml店舗１, ",")
-        Call sub各項目定義変換処理(strData, 27)
+        Call sub各項目定義変換処理(strData, C_店舗１)
 
         strData = Split(mXml画面定義.Xmlテンダー, ",")
-        Call sub各項目定義変換処理(strData, 28)
+        Call sub各項目定義変換処理(strData, C_テンダー)
 
         strData = Split(mXml画面定義.Xmlチェック1, ",")
-        Call subチェックボックス定義変換処理(strData, 1)
+        Call subチェックボックス定義変換処理(strData, C_チェック1)
         strData = Split(mXml画面定義.Xmlチェック2, ",")
-        Call subチェックボックス定義変換処理(strData, 2)
+        Call subチェックボックス定義変換処理(strData, C_チェック2)
 
         'ラジオ
         strData = Split(mXml画面定義.Xmlラジオ1, ",")
-        Call subラジオボックス定義変換処理(strData, 1)
+        Call subラジオボックス定義変換処理(strData, C_ラジオ1)
         strData = Split(mXml画面定義.Xmlラジオ2, ",")
-        Call subラジオボックス定義変換処理(strData, 2)
+        Call subラジオボックス定義変換処理(strData, C_ラジオ2)
         strData = Split(mXml画面定義.Xmlラジオ3, ",")
-        Call subラジオボックス定義変換処理(strData, 3)
+        Call subラジオボックス定義変換処理(strData, C_ラジオ3)
 
         strData = Split(mXml画面定義.Xml帳票ヘッダーA, ",")
-        Call sub帳票ヘッダー項目定義変換処理(strData, 1)
+        Call sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー1)
         strData = Split(mXml画面定義.Xml帳票ヘッダーB, ",")
-        Call sub帳票ヘッダー項目定義変換処理(strData, 2)
+        Call sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー2)
         strData = Split(mXml画面定義.Xml帳票ヘッダーC, ",")
-        Call sub帳票ヘッダー項目定義変換処理(strData, 3)
+        Call sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー3)
         strData = Split(mXml画面定義.Xml帳票ヘッダーD, ",")
-        Call sub帳票ヘッダー項目定義変換処理(strData, 4)
+        Call sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー4)
 
         'Command用
         gstrPrinterNm = mXml画面定義.Xmlプリンター
@@ -932,7 +932,7 @@ Public Class mFrmMT2491
 
         ' Item 16 is the product number, which is alphanumeric, so its bounds stay text. Every
         ' other item's bounds must be numeric for CLng.
-        If intI = 16 Then
+        If intI = C_品番 Then
             gudt項目Data(intI).mstrInitFrom = strData(13)             '初期値From
             gudt項目Data(intI).mstrInitTo = strData(14).Trim          '初期値To
         Else
@@ -1057,7 +1057,7 @@ Public Class mFrmMT2491
     ''' </summary>
     Private Function fncCSV_Write_Title() As Boolean
         Dim strbuf As String = ""
-        Dim i As Integer = 2
+        Dim i As Integer = C_ヘッダー2
 
         strbuf = strbuf + gudt帳票ヘッダー項目Data(i).mstrHeaderNm1.Trim + ","        '店舗
         strbuf = strbuf + gudt帳票ヘッダー項目Data(i).mstrHeaderNm2.Trim + ","        '店舗名称
@@ -1850,7 +1850,7 @@ Public Class mFrmMT2491
 
             .gintDataTableNo = 1                    ' 0:旧データテーブル（dtbMainOLD)
             ' 1:現データテーブル（dtbMain)
-            .gintBaraType = 1                       ' 0:バラなし
+            .gintBaraType = C_バラ                       ' 0:バラなし
             ' 1:バラあり
             .gblnFrmDisp = True                     ' true:FORM表示
             .gintTanaDate = 0                       ' 0:来週末
@@ -1874,14 +1874,14 @@ Public Class mFrmMT2491
                 .gPara基本(33).intGroup = 3             'サイズ
             End If
 
-            If gudt項目Data(1).mintFlag <> 0 Then
+            If gudt項目Data(C_店舗).mintFlag <> 0 Then
 
                 ' 99999 means any store may be chosen. Any other value fixes the filter to that
                 ' one store, whatever the screen shows.
                 If gintIni処理店舗 = 99999 Then
                     ' Flag 10 or 11 means a multi-select list from a picker form instead of
                     ' From/To boxes.
-                    If gudt項目Data(1).mintFlag = 10 Or gudt項目Data(1).mintFlag = 11 Then          '範囲入力
+                    If gudt項目Data(C_店舗).mintFlag = 10 Or gudt項目Data(C_店舗).mintFlag = 11 Then          '範囲入力
                         Call sub店舗_範囲_To_集計()
                     Else
                         If CLng(gFrmプリント範囲.txt店舗From.Text) = 0 And CLng(gFrmプリント範囲.txt店舗To.Text) >= 99999 Then
@@ -1901,20 +1901,20 @@ Public Class mFrmMT2491
             End If
 
             ' The base date goes in as both bounds, with its filter flag off.
-            If gudt項目Data(3).mintFlag = 1 Then
+            If gudt項目Data(C_日付).mintFlag = 1 Then
                 .gPara基本(1).blnWhereFlag = False
                 .gPara基本(1).lngFrom = mlngDate_S
                 .gPara基本(1).lngTo = mlngDate_S
             End If
 
-            If gudt項目Data(5).mintFlag = 1 Then
+            If gudt項目Data(C_分類).mintFlag = 1 Then
                 If CLng(gFrmプリント範囲.txt分類From.Text) = 0 And CLng(gFrmプリント範囲.txt分類To.Text) >= 9999 Then
 
                 Else
                     .gPara基本(5).blnWhereFlag = True
                     ' ToTxtFlag 1 means From and To form a range. Otherwise only the From box is
                     ' used, as a single value.
-                    If gudt項目Data(5).mintToTxtFlag = 1 Then                      '範囲指定
+                    If gudt項目Data(C_分類).mintToTxtFlag = 1 Then                      '範囲指定
                         .gPara基本(5).lngFrom = CLng(gFrmプリント範囲.txt分類From.Text)
                         .gPara基本(5).lngTo = CLng(gFrmプリント範囲.txt分類To.Text)
                     Else
@@ -1924,14 +1924,14 @@ Public Class mFrmMT2491
                 End If
             End If
 
-            If gudt項目Data(6).mintFlag <> 0 Then
-                If gudt項目Data(6).mintFlag = 10 Or gudt項目Data(6).mintFlag = 11 Then          '範囲入力
+            If gudt項目Data(C_部門).mintFlag <> 0 Then
+                If gudt項目Data(C_部門).mintFlag = 10 Or gudt項目Data(C_部門).mintFlag = 11 Then          '範囲入力
                     Call sub部門_範囲_To_集計()
                 Else
                     If CLng(gFrmプリント範囲.txt部門From.Text) = 0 And CLng(gFrmプリント範囲.txt部門To.Text) >= 9999 Then
                     Else
                         .gPara基本(6).blnWhereFlag = True
-                        If gudt項目Data(6).mintToTxtFlag = 1 Then                    '範囲指定
+                        If gudt項目Data(C_部門).mintToTxtFlag = 1 Then                    '範囲指定
                             .gPara基本(6).lngFrom = CLng(gFrmプリント範囲.txt部門From.Text)
                             .gPara基本(6).lngTo = CLng(gFrmプリント範囲.txt部門To.Text)
                         Else
@@ -1942,14 +1942,14 @@ Public Class mFrmMT2491
                 End If
             End If
 
-            If gudt項目Data(7).mintFlag <> 0 Then
-                If gudt項目Data(7).mintFlag = 10 Or gudt項目Data(7).mintFlag = 11 Then          '範囲入力
+            If gudt項目Data(C_仕入先).mintFlag <> 0 Then
+                If gudt項目Data(C_仕入先).mintFlag = 10 Or gudt項目Data(C_仕入先).mintFlag = 11 Then          '範囲入力
                     Call sub仕入先_範囲_To_集計()
                 Else
                     If CLng(gFrmプリント範囲.txt仕入先From.Text) = 0 And CLng(gFrmプリント範囲.txt仕入先To.Text) >= 999999 Then
                     Else
                         .gPara基本(7).blnWhereFlag = True
-                        If gudt項目Data(7).mintToTxtFlag = 1 Then                  '範囲指定
+                        If gudt項目Data(C_仕入先).mintToTxtFlag = 1 Then                  '範囲指定
                             .gPara基本(7).lngFrom = CLng(gFrmプリント範囲.txt仕入先From.Text)
                             .gPara基本(7).lngTo = CLng(gFrmプリント範囲.txt仕入先To.Text)
                         Else
@@ -1960,14 +1960,14 @@ Public Class mFrmMT2491
                 End If
             End If
 
-            If gudt項目Data(8).mintFlag <> 0 Then
-                If gudt項目Data(8).mintFlag = 10 Or gudt項目Data(8).mintFlag = 11 Then          '範囲入力
+            If gudt項目Data(C_メーカー).mintFlag <> 0 Then
+                If gudt項目Data(C_メーカー).mintFlag = 10 Or gudt項目Data(C_メーカー).mintFlag = 11 Then          '範囲入力
                     Call subメーカー_範囲_To_集計()
                 Else
                     If CLng(gFrmプリント範囲.txtメーカーFrom.Text) = 0 And CLng(gFrmプリント範囲.txtメーカーTo.Text) >= 999999999 Then
                     Else
                         .gPara基本(8).blnWhereFlag = True
-                        If gudt項目Data(8).mintToTxtFlag = 1 Then                '範囲指定
+                        If gudt項目Data(C_メーカー).mintToTxtFlag = 1 Then                '範囲指定
                             .gPara基本(8).lngFrom = CLng(gFrmプリント範囲.txtメーカーFrom.Text)
                             .gPara基本(8).lngTo = CLng(gFrmプリント範囲.txtメーカーTo.Text)
                         Else
@@ -1978,14 +1978,14 @@ Public Class mFrmMT2491
                 End If
             End If
 
-            If gudt項目Data(16).mintFlag = 1 Then
+            If gudt項目Data(C_品番).mintFlag = 1 Then
 
                 ' A blank From together with a To at the fifteen-z default counts as all product
                 ' numbers. The comparison is between strings, not numbers.
                 If gFrmプリント範囲.txt品番From.Text.Trim = "" And gFrmプリント範囲.txt品番to.Text >= "zzzzzzzzzzzzzzz" Then
                 Else
                     .gPara基本(26).blnWhereFlag = True
-                    If gudt項目Data(16).mintToTxtFlag = 1 Then                '範囲指定
+                    If gudt項目Data(C_品番).mintToTxtFlag = 1 Then                '範囲指定
                         .gstrHINBANFrom = gFrmプリント範囲.txt品番From.Text
                         .gstrHINBANTo = gFrmプリント範囲.txt品番to.Text
                     Else
