@@ -483,8 +483,7 @@ Module ModMT2491_Main
             ' Only slot 0 of mudtSNAME is filled, so each call overwrites the previous colour.
             .mudtSNAME(0).mintKAISYA = gintIni会社
             .mudtSNAME(0).mintMAIN = 8
-            ' Widening Integer to Long cannot overflow.
-            .mudtSNAME(0).mlngSUB = CLng(intCOLOR)
+            .mudtSNAME(0).mlngSUB = intCOLOR
             blnRetBool = .fncその他名_get()
 
             If blnRetBool = True Then

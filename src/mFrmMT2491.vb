@@ -820,42 +820,42 @@ Public Class mFrmMT2491
         gudtチェックボックス項目Data(intI).mblnchkNm1Flag = CBool(strData(7))             'チェック項目１表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm1_X = CInt(strData(8))             'チェック項目１座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm1_Y = CInt(strData(9))             'チェック項目１座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm1 = CStr(strData(10).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm1 = strData(10).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm2Flag = CBool(strData(11))             'チェック項目２表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm2_X = CInt(strData(12))             'チェック項目２座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm2_Y = CInt(strData(13))             'チェック項目２座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm2 = CStr(strData(14).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm2 = strData(14).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm3Flag = CBool(strData(15))             'チェック項目３表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm3_X = CInt(strData(16))             'チェック項目３座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm3_Y = CInt(strData(17))             'チェック項目３座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm3 = CStr(strData(18).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm3 = strData(18).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm4Flag = CBool(strData(19))             'チェック項目４表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm4_X = CInt(strData(20))             'チェック項目４座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm4_Y = CInt(strData(21))             'チェック項目４座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm4 = CStr(strData(22).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm4 = strData(22).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm5Flag = CBool(strData(23))             'チェック項目５表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm5_X = CInt(strData(24))             'チェック項目５座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm5_Y = CInt(strData(25))             'チェック項目５座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm5 = CStr(strData(26).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm5 = strData(26).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm6Flag = CBool(strData(27))             'チェック項目６表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm6_X = CInt(strData(28))             'チェック項目６座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm6_Y = CInt(strData(29))             'チェック項目６座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm6 = CStr(strData(30).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm6 = strData(30).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm7Flag = CBool(strData(31))             'チェック項目７表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm7_X = CInt(strData(32))             'チェック項目７座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm7_Y = CInt(strData(33))             'チェック項目７座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm7 = CStr(strData(34).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm7 = strData(34).Trim
 
         gudtチェックボックス項目Data(intI).mblnchkNm8Flag = CBool(strData(35))             'チェック項目８表示の有無
         gudtチェックボックス項目Data(intI).mintchkNm8_X = CInt(strData(36))             'チェック項目８座標位置　Ｘ
         gudtチェックボックス項目Data(intI).mintchkNm8_Y = CInt(strData(37))             'チェック項目８座標位置　Ｙ
-        gudtチェックボックス項目Data(intI).mstrchkNm8 = CStr(strData(38).Trim)
+        gudtチェックボックス項目Data(intI).mstrchkNm8 = strData(38).Trim
 
     End Sub
 
@@ -873,35 +873,35 @@ Public Class mFrmMT2491
         gudtラジオボックス項目Data(intI).mblnchkNm1Flag = CBool(strData(7))             'チェック項目１表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm1_X = CInt(strData(8))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm1_Y = CInt(strData(9))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm1 = CStr(strData(10).Trim)          'ラジオチェックNo1　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm1 = strData(10).Trim          'ラジオチェックNo1　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm2Flag = CBool(strData(11))             'チェック項目２表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm2_X = CInt(strData(12))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm2_Y = CInt(strData(13))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm2 = CStr(strData(14).Trim)          'ラジオチェックNo2　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm2 = strData(14).Trim          'ラジオチェックNo2　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm3Flag = CBool(strData(15))             'チェック項目３表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm3_X = CInt(strData(16))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm3_Y = CInt(strData(17))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm3 = CStr(strData(18).Trim)          'ラジオチェックNo3　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm3 = strData(18).Trim          'ラジオチェックNo3　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm4Flag = CBool(strData(19))             'チェック項目４表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm4_X = CInt(strData(20))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm4_Y = CInt(strData(21))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm4 = CStr(strData(22).Trim)          'ラジオチェックNo4　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm4 = strData(22).Trim          'ラジオチェックNo4　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm5Flag = CBool(strData(23))             'チェック項目５表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm5_X = CInt(strData(24))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm5_Y = CInt(strData(25))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm5 = CStr(strData(26).Trim)          'ラジオチェックNo5　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm5 = strData(26).Trim          'ラジオチェックNo5　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm6Flag = CBool(strData(27))             'チェック項目６表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm6_X = CInt(strData(28))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm6_Y = CInt(strData(29))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm6 = CStr(strData(30).Trim)          'ラジオチェックNo6　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm6 = strData(30).Trim          'ラジオチェックNo6　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm7Flag = CBool(strData(31))             'チェック項目７表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm7_X = CInt(strData(32))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm7_Y = CInt(strData(33))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm7 = CStr(strData(34).Trim)          'ラジオチェックNo7　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm7 = strData(34).Trim          'ラジオチェックNo7　項目名
         gudtラジオボックス項目Data(intI).mblnchkNm8Flag = CBool(strData(35))             'チェック項目８表示の有無
         gudtラジオボックス項目Data(intI).mintchkNm8_X = CInt(strData(36))             'ラジオチェック　座標位置　Ｘ
         gudtラジオボックス項目Data(intI).mintchkNm8_Y = CInt(strData(37))             'ラジオチェック　座標位置　Ｙ
-        gudtラジオボックス項目Data(intI).mstrchkNm8 = CStr(strData(38).Trim)          'ラジオチェックNo8　項目名
+        gudtラジオボックス項目Data(intI).mstrchkNm8 = strData(38).Trim          'ラジオチェックNo8　項目名
 
     End Sub
 
