@@ -347,7 +347,6 @@ Module ModMT2491_Main
     ''' </summary>
     Public Function gFnc店舗名称取得(ByVal intCd As Integer) As String
 
-        Dim blnRetBool As Boolean
         gFnc店舗名称取得 = ""
 
         ' gobjTenpo is shared module state. Each call overwrites its company and code, so the
@@ -357,8 +356,7 @@ Module ModMT2491_Main
             ' module is keyed by it.
             .mintKAISYA = gintIni会社
             .mintCD = intCd
-            blnRetBool = .fncTENPO_Check
-            If blnRetBool = True Then
+            If .fncTENPO_Check = True Then
                 gFnc店舗名称取得 = .mstrTENPO_Name
             Else
                 ' Inside this inner With, the leading dots refer to gobjCommDB, not the master
@@ -378,14 +376,12 @@ Module ModMT2491_Main
     ''' </summary>
     Public Function gFnc部門名称取得(ByVal intCd As Integer) As String
 
-        Dim blnRetBool As Boolean
         gFnc部門名称取得 = ""
 
         With gobjBumon
             .mintKaisya = gintIni会社
             .mintCd = intCd
-            blnRetBool = .fncBumon_Check
-            If blnRetBool = True Then
+            If .fncBumon_Check = True Then
                 gFnc部門名称取得 = .mstrBumon_Name
             Else
                 With gobjCommDB
@@ -403,14 +399,12 @@ Module ModMT2491_Main
     ''' </summary>
     Public Function gFncメーカー名称取得(ByVal intCd As Integer) As String
 
-        Dim blnRetBool As Boolean
         gFncメーカー名称取得 = ""
 
         With gobjMaker
             .mintKaisya = gintIni会社
             .mintCd = intCd
-            blnRetBool = .fncMaker_Check
-            If blnRetBool = True Then
+            If .fncMaker_Check = True Then
                 gFncメーカー名称取得 = .mstrMaker_Name
             Else
                 With gobjCommDB
@@ -427,14 +421,12 @@ Module ModMT2491_Main
     ''' Same pattern as the store lookup, against the category object.
     ''' </summary>
     Public Function gFnc分類名称取得(ByVal intCd As Integer) As String
-        Dim blnRetBool As Boolean
         gFnc分類名称取得 = ""
 
         With gobjBunri
             .mintKAISYA = gintIni会社
             .mintCD = intCd
-            blnRetBool = .fncBUNRI_Check
-            If blnRetBool = True Then
+            If .fncBUNRI_Check = True Then
                 gFnc分類名称取得 = .mstrBUNRI_Name
             Else
                 With gobjCommDB
@@ -451,15 +443,13 @@ Module ModMT2491_Main
     ''' The item number is a string key and is passed on unchanged from here.
     ''' </summary>
     Public Function gFnc品番名称取得(ByVal strHinban As String) As String
-        Dim blnRetBool As Boolean
         gFnc品番名称取得 = ""
 
         With gobjHinban
             .mintKAISYA = gintIni会社
             .mstrHINBAN = strHinban
-            blnRetBool = .Fnc品番_Check_2
 
-            If blnRetBool = True Then
+            If .Fnc品番_Check_2 = True Then
                 gFnc品番名称取得 = .mstrHINBAN_NM
             Else
                 With gobjCommDB
@@ -476,7 +466,6 @@ Module ModMT2491_Main
     ''' code.
     ''' </summary>
     Public Function gFncカラー名称取得(ByVal intCOLOR As Integer) As String
-        Dim blnRetBool As Boolean
         gFncカラー名称取得 = ""
 
         With gobjSNAME
@@ -484,9 +473,8 @@ Module ModMT2491_Main
             .mudtSNAME(0).mintKAISYA = gintIni会社
             .mudtSNAME(0).mintMAIN = 8
             .mudtSNAME(0).mlngSUB = intCOLOR
-            blnRetBool = .fncその他名_get()
 
-            If blnRetBool = True Then
+            If .fncその他名_get() = True Then
                 gFncカラー名称取得 = .mudtSNAME(0).mstrNM
             Else
                 With gobjCommDB

@@ -44,10 +44,8 @@ Public Class RptMT2491_Out
 		Dim lintCnt As Integer '行数カウント用
 		Dim lblnNextPrint As Boolean
 		Dim lblnBeforePrint As Boolean '２件前読込み用
-		Dim lintColCounts As Integer
         Dim lrowr_before As DataRow
         Dim lrowr_next As DataRow
-        lintColCounts = gdtbMain.Columns.Count
 
 		'予備処理
 		lintCnt = 0
@@ -432,46 +430,44 @@ Public Class RptMT2491_Out
         '検索条件パッケージの作成
         Dim drRowSearch As DataRow
         Dim i As Integer
-        Dim frmGetHis As Frmプリント範囲.mFrmプリント範囲
 
 
         With dtbTitle
             ' Only cases 1, 3, 5, 6, 7, 8 and 16 add rows; other item numbers are ignored.
             For i = 1 To 23
-                frmGetHis = gFrmプリント範囲
                 Select Case i
                     Case C_店舗 '店舗
                         ' A store row is added when the store item is chosen, or when one store
                         ' other than 99999 is processed. In that case To is left at its defaults,
                         ' so only From prints.
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Or (gintIni処理店舗 <> 99999) Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Or (gintIni処理店舗 <> 99999) Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt店舗From.Text 'タイトル FROM
                             If gintIni処理店舗 = 99999 Then
                                 drRowSearch.Item("TO") = gFrmプリント範囲.txt店舗To.Text 'タイトル TO
-                                drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag
+                                drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag
                             End If
                             .Rows.Add(drRowSearch)
                         End If
-                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 11 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 10 Or gFrmプリント範囲.gudt項目Data(i).mintFlag = 11 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = "自由選択"
                             drRowSearch.Item("TO") = ""
                             drRowSearch.Item("TOFLAG") = 0 'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
                     Case C_日付 '日付
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt日付From.Text 'タイトル FROM
                             ' The date To part, and TOFLAG 1, are set only when the To box is
                             ' visible.
@@ -482,58 +478,58 @@ Public Class RptMT2491_Out
                             .Rows.Add(drRowSearch)
                         End If
                     Case C_分類 '分類
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt分類From.Text 'タイトル FROM
                             drRowSearch.Item("TO") = gFrmプリント範囲.txt分類To.Text 'タイトル TO
-                            drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
+                            drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
                     Case C_部門 '部門
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt部門From.Text 'タイトル From
                             drRowSearch.Item("TO") = gFrmプリント範囲.txt部門To.Text 'タイトル To
-                            drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
+                            drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
                         ' Flags 10 and 11 print "自由選択" with no range in place of the entered
                         ' values.
-                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 11 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 10 Or gFrmプリント範囲.gudt項目Data(i).mintFlag = 11 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
 
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = "自由選択"
                             drRowSearch.Item("TO") = ""
                             drRowSearch.Item("TOFLAG") = 0  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
                     Case C_仕入先 '仕入先
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt仕入先From.Text 'タイトル From
                             drRowSearch.Item("TO") = gFrmプリント範囲.txt仕入先To.Text 'タイトル To
 
-                            drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
+                            drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
-                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 11 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 10 Or gFrmプリント範囲.gudt項目Data(i).mintFlag = 11 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
 
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = "自由選択"
                             drRowSearch.Item("TO") = ""
                             drRowSearch.Item("TOFLAG") = 0  'タイトル  TOのフラグ
@@ -541,23 +537,23 @@ Public Class RptMT2491_Out
                         End If
 
                     Case C_メーカー 'メーカー
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txtメーカーFrom.Text 'タイトル From
                             drRowSearch.Item("TO") = gFrmプリント範囲.txtメーカーTo.Text 'タイトル To
 
-                            drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
+                            drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
-                        If frmGetHis.gudt項目Data(i).mintFlag = 10 Or frmGetHis.gudt項目Data(i).mintFlag = 11 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 10 Or gFrmプリント範囲.gudt項目Data(i).mintFlag = 11 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
 
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = "自由選択"
                             drRowSearch.Item("TO") = ""
                             drRowSearch.Item("TOFLAG") = 0  'タイトル  TOのフラグ
@@ -565,16 +561,16 @@ Public Class RptMT2491_Out
                         End If
                         'カスタム検索
                     Case C_品番 '商品
-                        If frmGetHis.gudt項目Data(i).mintFlag = 1 Then
+                        If gFrmプリント範囲.gudt項目Data(i).mintFlag = 1 Then
                             intJ = intJ + 1
                             drRowSearch = dtbTitle.NewRow
-                            drRowSearch.Item("POSY") = frmGetHis.gudt項目Data(i).mintPosY
+                            drRowSearch.Item("POSY") = gFrmプリント範囲.gudt項目Data(i).mintPosY
 
-                            drRowSearch.Item("NAME") = Replace(frmGetHis.gudt項目Data(i).mstrName, "*", "") 'タイトル
+                            drRowSearch.Item("NAME") = Replace(gFrmプリント範囲.gudt項目Data(i).mstrName, "*", "") 'タイトル
                             drRowSearch.Item("FROM") = gFrmプリント範囲.txt品番From.Text 'タイトル From
                             drRowSearch.Item("TO") = gFrmプリント範囲.txt品番to.Text 'タイトル To
 
-                            drRowSearch.Item("TOFLAG") = frmGetHis.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
+                            drRowSearch.Item("TOFLAG") = gFrmプリント範囲.gudt項目Data(i).mintToTxtFlag  'タイトル  TOのフラグ
                             .Rows.Add(drRowSearch)
                         End If
                 End Select

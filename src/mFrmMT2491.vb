@@ -641,9 +641,6 @@ Public Class mFrmMT2491
     Private Sub subXml_to_項目Data()
 
         Dim strData() As String
-        Dim strSinki() As String
-        Dim strSyusei() As String
-        Dim strSakujo() As String
 
         gudt項目Data(0).mintHome = 14
         'タイトル
@@ -960,7 +957,6 @@ Public Class mFrmMT2491
         ' Asks for a file through the common save dialog, then writes the header and rows. Status
         ' 0 means a file was chosen; 1 and 2 only show their message. The last-used folder is
         ' remembered only after every row was written.
-        Dim strFileNm As String
         Dim CDB_Status As Integer
 
         With gobjCommDB
@@ -983,7 +979,6 @@ Public Class mFrmMT2491
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"  '//拡張子
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileNm = gobjCommDB.mstrCSV_Write_File_Name
         CDB_Status = gobjCommDB.mintCSV_Write_Status
         If CDB_Status = 0 Then
 
@@ -1090,16 +1085,10 @@ Public Class mFrmMT2491
     Private Function fncCSV_Write_Item() As Boolean
         Dim strbuf As String
         Dim i As Integer
-        Dim j As Integer
-        Dim colCnt_Max As Integer
-        Dim rowCnt As Integer
         Dim rowCnt_now As Integer
-        Dim bln As Boolean
         Dim DataRowHinban As DataRow
         Dim blnCSV As Boolean
 
-        colCnt_Max = gdtbMain.Columns.Count
-        rowCnt = 0
         rowCnt_now = 0
 
         '//プログレスバー処理
@@ -1764,9 +1753,7 @@ Public Class mFrmMT2491
                     If fnc実行条件チェック() = True Then
                         Call subプリント実行処理()
                         If mdecRec_Cnt <= 0 Then
-                            With gobjCommDB
-                                gFrmプリント範囲.CntFP.mcntFPstrMsg = ""
-                            End With
+                            gFrmプリント範囲.CntFP.mcntFPstrMsg = ""
                             .CntFP.cntsubFP_Disp(5)
                         Else
                             With gobjCommDB
@@ -1800,7 +1787,6 @@ Public Class mFrmMT2491
             End Select
         End With
 
-        e = 0
     End Sub
 
     ''' <summary>
@@ -1842,8 +1828,6 @@ Public Class mFrmMT2491
     ''' the field's largest value (9999, 999999 or 999999999), which covers everything.
     ''' </summary>
     Private Sub sub集計明細_共通項目作成()
-        Dim strKey As String = ""
-        Dim intCnt As Integer = 0
 
         With gFrm集計明細
             .subPara_new()
@@ -2126,7 +2110,6 @@ Public Class mFrmMT2491
         ' Picks the PDF file through the same common save dialog used for CSV and returns its
         ' status: 0 chosen, 1 and 2 not written, anything else a failure. The caller shows the
         ' report only on 0.
-        Dim strFileNm As String
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") + "ＰＤＦ書出し" '//ファイルタイトル
         gobjCommDB.mstrCSV_Write_Path = gstrIniPDF_PATH '//書出し場所
@@ -2135,7 +2118,6 @@ Public Class mFrmMT2491
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"  '//拡張子
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileNm = gobjCommDB.mstrCSV_Write_File_Name
         subPDFFile_Out = gobjCommDB.mintCSV_Write_Status
         If subPDFFile_Out = 0 Then
             With gobjCommDB
