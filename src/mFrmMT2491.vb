@@ -1762,7 +1762,7 @@ Public Class mFrmMT2491
                                 End If
                             End With
                             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
-                            intRtn = subPDFFile_Out()
+                            intRtn = fncPDFFile_Out()
                             ' The report form opens for PDF only when a file was chosen (status
                             ' 0).
                             If intRtn = 0 Then
@@ -1991,11 +1991,11 @@ Public Class mFrmMT2491
     Private Sub sub店舗_範囲_To_集計()
         Dim intI As Integer
         Dim intCNT As Integer
-        Dim intCNTそろ As Integer
+        Dim intIdx As Integer
         intCNT = gFrmプリント範囲.gFrm店舗選択.mintTenpo_Max
 
         With gFrm集計明細
-            intCNTそろ = -1
+            intIdx = -1
             .gPara基本(3).blnWhereFlag = True
             ReDim .mudtTENPO_SET(-1)
             .mintTENPO_Free_MAX = 0
@@ -2003,11 +2003,11 @@ Public Class mFrmMT2491
 
             For intI = 0 To intCNT - 1
                 If gFrmプリント範囲.gFrm店舗選択.mudtTENPO_SET(intI).blnTSEL = True Then
-                    intCNTそろ = intCNTそろ + 1
+                    intIdx = intIdx + 1
 
-                    .mintTENPO_Free_MAX = intCNTそろ + 1
-                    ReDim Preserve .mudtTENPO_SET(intCNTそろ)
-                    .mudtTENPO_SET(intCNTそろ) = gFrmプリント範囲.gFrm店舗選択.mudtTENPO_SET(intI).intCd
+                    .mintTENPO_Free_MAX = intIdx + 1
+                    ReDim Preserve .mudtTENPO_SET(intIdx)
+                    .mudtTENPO_SET(intIdx) = gFrmプリント範囲.gFrm店舗選択.mudtTENPO_SET(intI).intCd
                 End If
             Next
         End With
@@ -2020,11 +2020,11 @@ Public Class mFrmMT2491
     Private Sub sub部門_範囲_To_集計()
         Dim intI As Integer
         Dim intCNT As Integer
-        Dim intCNTそろ As Integer
+        Dim intIdx As Integer
         intCNT = gFrmプリント範囲.gFrm部門選択.mintBumon_Max
 
         With gFrm集計明細
-            intCNTそろ = -1
+            intIdx = -1
             .gPara基本(6).blnWhereFlag = True
             ReDim .mudtBUMON_SET(-1)
             .mintBUMON_Free_MAX = 0
@@ -2032,11 +2032,11 @@ Public Class mFrmMT2491
 
             For intI = 0 To intCNT - 1
                 If gFrmプリント範囲.gFrm部門選択.mudtBUMON_SET(intI).blnBSEL = True Then
-                    intCNTそろ = intCNTそろ + 1
+                    intIdx = intIdx + 1
 
-                    .mintBUMON_Free_MAX = intCNTそろ + 1
-                    ReDim Preserve .mudtBUMON_SET(intCNTそろ)
-                    .mudtBUMON_SET(intCNTそろ) = gFrmプリント範囲.gFrm部門選択.mudtBUMON_SET(intI).intCd
+                    .mintBUMON_Free_MAX = intIdx + 1
+                    ReDim Preserve .mudtBUMON_SET(intIdx)
+                    .mudtBUMON_SET(intIdx) = gFrmプリント範囲.gFrm部門選択.mudtBUMON_SET(intI).intCd
                 End If
             Next
         End With
@@ -2049,11 +2049,11 @@ Public Class mFrmMT2491
     Private Sub sub仕入先_範囲_To_集計()
         Dim intI As Integer
         Dim intCNT As Integer
-        Dim intCNTそろ As Integer
+        Dim intIdx As Integer
         intCNT = gFrmプリント範囲.gFrm仕入選択.mintSiire_Max
 
         With gFrm集計明細
-            intCNTそろ = -1
+            intIdx = -1
             .gPara基本(7).blnWhereFlag = True
             ReDim .mudtSIIRE_SET(-1)
             .mintSIIRE_Free_MAX = 0
@@ -2061,11 +2061,11 @@ Public Class mFrmMT2491
 
             For intI = 0 To intCNT - 1
                 If gFrmプリント範囲.gFrm仕入選択.mudtSiire_SET(intI).blnSEL = True Then
-                    intCNTそろ = intCNTそろ + 1
+                    intIdx = intIdx + 1
 
-                    .mintSIIRE_Free_MAX = intCNTそろ + 1
-                    ReDim Preserve .mudtSIIRE_SET(intCNTそろ)
-                    .mudtSIIRE_SET(intCNTそろ) = gFrmプリント範囲.gFrm仕入選択.mudtSiire_SET(intI).intCd
+                    .mintSIIRE_Free_MAX = intIdx + 1
+                    ReDim Preserve .mudtSIIRE_SET(intIdx)
+                    .mudtSIIRE_SET(intIdx) = gFrmプリント範囲.gFrm仕入選択.mudtSiire_SET(intI).intCd
                 End If
             Next
         End With
@@ -2078,11 +2078,11 @@ Public Class mFrmMT2491
     Private Sub subメーカー_範囲_To_集計()
         Dim intI As Integer
         Dim intCNT As Integer
-        Dim intCNTそろ As Integer
+        Dim intIdx As Integer
         intCNT = gFrmプリント範囲.gFrmメーカー選択.mintmaker_Max
 
         With gFrm集計明細
-            intCNTそろ = -1
+            intIdx = -1
             .gPara基本(8).blnWhereFlag = True
             ReDim .mudtMAKER_SET(-1)
             .mintMAKER_Free_MAX = 0
@@ -2090,11 +2090,11 @@ Public Class mFrmMT2491
 
             For intI = 0 To intCNT - 1
                 If gFrmプリント範囲.gFrmメーカー選択.mudtmaker_SET(intI).blnSEL = True Then
-                    intCNTそろ = intCNTそろ + 1
+                    intIdx = intIdx + 1
 
-                    .mintMAKER_Free_MAX = intCNTそろ + 1
-                    ReDim Preserve .mudtMAKER_SET(intCNTそろ)
-                    .mudtMAKER_SET(intCNTそろ) = gFrmプリント範囲.gFrmメーカー選択.mudtmaker_SET(intI).intCd
+                    .mintMAKER_Free_MAX = intIdx + 1
+                    ReDim Preserve .mudtMAKER_SET(intIdx)
+                    .mudtMAKER_SET(intIdx) = gFrmプリント範囲.gFrmメーカー選択.mudtmaker_SET(intI).intCd
                 End If
             Next
         End With
@@ -2106,7 +2106,7 @@ Public Class mFrmMT2491
     '*　引数：なし
     '*　戻値：書出し状態
     '*******************************************************************************************
-    Private Function subPDFFile_Out() As Integer
+    Private Function fncPDFFile_Out() As Integer
         ' Picks the PDF file through the same common save dialog used for CSV and returns its
         ' status: 0 chosen, 1 and 2 not written, anything else a failure. The caller shows the
         ' report only on 0.
@@ -2118,22 +2118,22 @@ Public Class mFrmMT2491
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"  '//拡張子
         gobjCommDB.pfcCSV_Write_Main()
 
-        subPDFFile_Out = gobjCommDB.mintCSV_Write_Status
-        If subPDFFile_Out = 0 Then
+        fncPDFFile_Out = gobjCommDB.mintCSV_Write_Status
+        If fncPDFFile_Out = 0 Then
             With gobjCommDB
                 If .FncGET_MSG(29, 29) = True Then
                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                 End If
             End With
             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
-        ElseIf subPDFFile_Out = 1 Then
+        ElseIf fncPDFFile_Out = 1 Then
             With gobjCommDB
                 If .FncGET_MSG(21, 21) = True Then
                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                 End If
             End With
             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
-        ElseIf subPDFFile_Out = 2 Then
+        ElseIf fncPDFFile_Out = 2 Then
             With gobjCommDB
                 If .FncGET_MSG(23, 23) = True Then
                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
