@@ -1,7 +1,7 @@
 Imports MT2491
 
 ''' <summary>
-''' Ground: the stand-in client runs the program's given SQL, and the module's lookups read
+''' The stand-in client runs the program's given SQL, and the module's lookups read
 ''' the masters.
 ''' </summary>
 Public Class StartTest
