@@ -145,7 +145,7 @@ Namespace Frm集計明細
             ElseIf e.Error IsNot Nothing Then
                 subQuery_Error(e.Error)
             End If
-            Me.Close()
+            Me.DialogResult = DialogResult.OK
         End Sub
 
         Private Sub mbtn中止_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mbtn中止.Click
